@@ -35,6 +35,7 @@ namespace Framework.Tests
         }
         //----------------------------------------------------------------
         [Test]
+        [Explicit("Runs a stored procedure named \"SELECT * FROM Movies\", a call that no database here can answer")]
         public void aTest()
         {
             // The request is passed by ref, so DALReq may refer to a different object after the

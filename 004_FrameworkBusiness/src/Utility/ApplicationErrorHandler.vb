@@ -243,7 +243,7 @@ Public Class ApplicationErrorHandler
     For Each s In collection
       Try
         ' Items whose value can't be read are listed as "Unknown Value".
-        kvCol.Add(HttpUtility.HtmlEncode(s), HttpUtility.HtmlEncode(collection(s).Value))
+        kvCol.Add(HttpUtility.HtmlEncode(s), HttpUtility.HtmlEncode(collection(s)))
       Catch ex As Exception
         kvCol.Add(HttpUtility.HtmlEncode(s), "Unknown Value")
       End Try
