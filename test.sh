@@ -10,7 +10,7 @@ dotnet build -nologo -v q Backend.slnx >/dev/null
 run=$(mktemp -d)
 trap 'kill $(jobs -p) 2>/dev/null; wait; rm -rf "$run"' EXIT
 
-mariadb-install-db --user=root --datadir="$run/db" >/dev/null
+mariadb-install-db --no-defaults --user=root --datadir="$run/db" >/dev/null
 mariadbd --no-defaults --user=root --datadir="$run/db" --socket="$run/db.sock" --pid-file="$run/db.pid" \
   --bind-address=127.0.0.1 --port=3306 >"$run/db.log" 2>&1 &
 wait_for_port 3306

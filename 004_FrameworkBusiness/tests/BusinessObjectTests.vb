@@ -59,6 +59,11 @@ Public Class BusinessObjectTests
     o.Check(8, "rush")
     Assert.IsTrue(o.IsValid, "warnings leave the object valid")
     Assert.AreEqual("A bulk order", o.WarningNotices)
+
+    Dim rules As New ViolatedRules
+    rules.Assert("Name", "A name is required", True)
+    Assert.IsTrue(rules.IsBroken("Name"))
+    Assert.IsFalse(rules.IsBroken("Limit"))
   End Sub
 
   <Test>
