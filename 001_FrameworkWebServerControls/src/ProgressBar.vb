@@ -240,12 +240,14 @@ Public Class ProgressBar : Inherits System.Web.UI.WebControls.Image : Implements
         g.Clear(Color.White)
 
         DrawProgessBar(g)
+        g.Dispose()
 
-        ' The prefix keeps progress bar and e-mail masker entries apart in the shared Cache.
-        ' ProgressBarHandler reads this same "key" parameter back from Cache, so it has to be
-        ' the handler answering file.axd.
-        Dim strkey As String = "PBar" + Me.UniqueID.ToString
-        Page.Cache(strkey) = imgB
+        ' The prefix keeps progress bar and e-mail masker entries apart in the shared Cache, and
+        ' a new key for each render keeps one user's image from replacing another's; an entry
+        ' unused for 20 minutes is dropped. ProgressBarHandler reads this same "key" parameter
+        ' back from Cache, so it has to be the handler answering file.axd.
+        Dim strkey As String = "PBar" + Me.UniqueID.ToString + Guid.NewGuid().ToString("N")
+        Page.Cache.Insert(strkey, imgB, Nothing, Caching.Cache.NoAbsoluteExpiration, TimeSpan.FromMinutes(20))
         ' Decimal.ToString follows the current culture, so the decimal separator in the
         ' alternate text changes with it.
         Me.AlternateText = "Progress Bar @ " & Percentage.ToString & "%"
@@ -285,6 +287,7 @@ Public Class ProgressBar : Inherits System.Web.UI.WebControls.Image : Implements
         Dim r As RectangleF = New RectangleF(xCordinate, yCordinate, width, height)
         Dim b As New SolidBrush(BarBackColor)
         g.FillRectangle(b, r)
+        b.Dispose()
     End Sub
     Private Sub PaintBar(ByRef g As Graphics)
         Dim location As Double = 0
@@ -318,6 +321,7 @@ Public Class ProgressBar : Inherits System.Web.UI.WebControls.Image : Implements
         End If
         Dim b As New SolidBrush(BarColor)
         g.FillRectangle(b, r)
+        b.Dispose()
     End Sub
 End Class
 <ToolboxData("<{0}:GoBackButton runat=server> </{0}:GoBackButton>"), DefaultProperty("Text")> Public Class GoBackButton : Inherits System.Web.UI.WebControls.Button : Implements INamingContainer
@@ -333,13 +337,13 @@ End Class
     <Category("Data"), DefaultValue(""), Bindable(True), Browsable(True)> _
     Public Property BackQueryParameters() As String
         Get
-            If ViewState(Me.UniqueID + "QParams") Is Nothing Then Return String.Empty
+            If ViewState("QParams") Is Nothing Then Return String.Empty
             ' Any stored value, even an empty one, gets a leading "?", so set only the part
             ' after it, e.g. "id=5".
-            Return "?" + CType(ViewState(Me.UniqueID + "QParams"), String)
+            Return "?" + CType(ViewState("QParams"), String)
         End Get
         Set(ByVal Value As String)
-            ViewState(Me.UniqueID + "QParams") = Value
+            ViewState("QParams") = Value
         End Set
     End Property
 
@@ -592,14 +596,18 @@ Public Class EmailMasker : Inherits System.Web.UI.WebControls.Image : Implements
         g = Graphics.FromImage(imgB)
         g.Clear(Me.MaskBackColor)
         DrawText(g)
+        g.Dispose()
 
-        Dim strkey As String = "EMask" + Me.UniqueID.ToString
-        Page.Cache(strkey) = imgB
+        ' A new key for each render, as in ProgressBar, so no user is served another's image.
+        Dim strkey As String = "EMask" + Me.UniqueID.ToString + Guid.NewGuid().ToString("N")
+        Page.Cache.Insert(strkey, imgB, Nothing, Caching.Cache.NoAbsoluteExpiration, TimeSpan.FromMinutes(20))
         Me.ImageUrl = Me.ResolveUrl(String.Format("file.axd?key={0}", strkey))
     End Sub
     Private Sub DrawText(ByRef g As Graphics)
         ' Text is drawn once from the top-left corner without wrapping, so anything past the
         ' bitmap's width or height is cut off.
-        g.DrawString(Me.Text, Me.MaskFont, New SolidBrush(Me.MaskFontColor), 0, 0)
+        Dim b As New SolidBrush(Me.MaskFontColor)
+        g.DrawString(Me.Text, Me.MaskFont, b, 0, 0)
+        b.Dispose()
     End Sub
 End Class

@@ -27,8 +27,8 @@ Public Class WebForm1
     Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button1.Click
 
         ' CInt rounds half to even, so "12.5" gives 12 and "13.5" gives 14; empty or non-numeric
-        ' text throws InvalidCastException.
-        ProgressBar1.Percentage = CInt(TextBox1.Text)
+        ' text leaves the bar as it was.
+        If IsNumeric(TextBox1.Text) Then ProgressBar1.Percentage = CInt(TextBox1.Text)
     End Sub
 
 End Class

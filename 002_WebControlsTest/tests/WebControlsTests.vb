@@ -53,9 +53,12 @@ Public Class WebControlsTests
     Return Send(path, form.ToString())
   End Function
 
+  Private Shared Function ImageSource(ByVal html As String, ByVal id As String) As String
+    Return WebUtility.HtmlDecode(Regex.Match(html, "<img id=""" & id & """ src=""([^""]+)""").Groups(1).Value)
+  End Function
+
   Private Shared Function ImageSize(ByVal html As String, ByVal id As String) As Size
-    Dim src As String = Regex.Match(html, "<img id=""" & id & """ src=""([^""]+)""").Groups(1).Value
-    Dim reply As Reply = Send(WebUtility.HtmlDecode(src))
+    Dim reply As Reply = Send(ImageSource(html, id))
     Assert.AreEqual("image/jpeg", reply.Headers("Content-Type"))
     Using img As Image = Image.FromStream(New MemoryStream(reply.Body))
       Assert.AreEqual(ImageFormat.Jpeg, img.RawFormat)
@@ -72,6 +75,13 @@ Public Class WebControlsTests
     Dim posted As Reply = PostBack("webform1.aspx", page, "TextBox1=30&Button1=Set")
     StringAssert.Contains("alt=""Progress Bar @ 30%""", posted.Text)
     Assert.AreEqual(New Size(100, 10), ImageSize(posted.Text, "ProgressBar1"))
+    ' Empty text leaves the bar as it was.
+    StringAssert.Contains("alt=""Progress Bar @ 30%""", PostBack("webform1.aspx", posted, "TextBox1=&Button1=Set").Text)
+
+    ' Another user's bar leaves this user's image as it was.
+    Dim image As Byte() = Send(ImageSource(posted.Text, "ProgressBar1")).Body
+    PostBack("webform1.aspx", page, "TextBox1=80&Button1=Set")
+    CollectionAssert.AreEqual(image, Send(ImageSource(posted.Text, "ProgressBar1")).Body)
   End Sub
 
   <Test>
@@ -91,6 +101,9 @@ Public Class WebControlsTests
     Dim form1 As Reply = Send("webform1.aspx", referer:=referrer)
     StringAssert.EndsWith("/webform2.aspx?QID=1", PostBack("webform1.aspx", form1, "GoBackButton1=Back").Headers("Location"))
     StringAssert.EndsWith("/webform2.aspx", PostBack("webform1.aspx", form1, "GoBackButton2=Back").Headers("Location"))
+    ' Set in markup, inside a naming container.
+    Dim inPanel As Reply = Send("tests/controls.aspx", referer:=referrer)
+    StringAssert.EndsWith("/webform2.aspx?QID=2", PostBack("tests/controls.aspx", inPanel, "ExportPanel2$GoBackButton1=Back").Headers("Location"))
   End Sub
 
   <Test>

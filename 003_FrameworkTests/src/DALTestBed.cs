@@ -27,7 +27,7 @@ namespace Framework.Tests
             tmpReq.CSName = string.Empty;
             tmpReq.IsTransactional = false;
             tmpReq.Query = "SELECT * FROM Movies";
-            tmpReq.QueryType = QueryType.StoredProcedure;
+            tmpReq.QueryType = QueryType.Text;
             tmpReq.DatabaseType = DBType.MSSQL;
 
             // This clears only the local alias, and DALReq still holds the configured request.
@@ -35,7 +35,6 @@ namespace Framework.Tests
         }
         //----------------------------------------------------------------
         [Test]
-        [Explicit("Runs a stored procedure named \"SELECT * FROM Movies\", a call that no database here can answer")]
         public void aTest()
         {
             // The request is passed by ref, so DALReq may refer to a different object after the
