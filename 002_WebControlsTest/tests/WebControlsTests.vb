@@ -79,9 +79,10 @@ Public Class WebControlsTests
     StringAssert.Contains("alt=""Progress Bar @ 30%""", PostBack("webform1.aspx", posted, "TextBox1=&Button1=Set").Text)
 
     ' Another user's bar leaves this user's image as it was.
-    Dim image As Byte() = Send(ImageSource(posted.Text, "ProgressBar1")).Body
+    Dim source As String = ImageSource(posted.Text, "ProgressBar1")
+    Dim image As Byte() = Send(source).Body
     PostBack("webform1.aspx", page, "TextBox1=80&Button1=Set")
-    CollectionAssert.AreEqual(image, Send(ImageSource(posted.Text, "ProgressBar1")).Body)
+    CollectionAssert.AreEqual(image, Send(source).Body)
   End Sub
 
   <Test>
