@@ -24,8 +24,8 @@ wait_for_port() {
 [ "${BASH_SOURCE[0]}" = "$0" ] || return 0  # sourced for the functions above
 
 need_packages mono-complete mono-fastcgi-server4 nginx-light libgdiplus
-dotnet build -nologo -v q 002_WebControlsTest/src/WebControlsTest.vbproj >/dev/null
-app=$PWD/002_WebControlsTest/src
+dotnet build -nologo -v q WebControlsTest/src/WebControlsTest.vbproj >/dev/null
+app=$PWD/WebControlsTest/src
 run=$(mktemp -d)
 trap 'kill $(jobs -p) 2>/dev/null; wait; rm -rf "$run"' EXIT
 trap 'exit 0' INT TERM

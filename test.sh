@@ -14,7 +14,7 @@ mariadb-install-db --no-defaults --user=root --datadir="$run/db" >/dev/null
 mariadbd --no-defaults --user=root --datadir="$run/db" --socket="$run/db.sock" --pid-file="$run/db.pid" \
   --bind-address=127.0.0.1 --port=3306 >"$run/db.log" 2>&1 &
 wait_for_port 3306
-mariadb --socket="$run/db.sock" -uroot < 003_FrameworkTests/src/Movies.sql
+mariadb --socket="$run/db.sock" -uroot < FrameworkTests/src/Movies.sql
 
 # Mono sends an HTML body as one line, so the server takes lines longer than RFC 5321's limit.
 mkdir -p "$run/mail/tmp" "$run/mail/new" "$run/mail/cur"
@@ -23,14 +23,14 @@ mkdir -p "$run/mail/tmp" "$run/mail/new" "$run/mail/cur"
 wait_for_port 25
 export SMTP_MAILDIR=$run/mail
 
-APPS="/tests/:$PWD/002_WebControlsTest/tests" bash start.sh &
+APPS="/tests/:$PWD/WebControlsTest/tests" bash start.sh &
 wait_for_port "$PORT"
 export WEBCONTROLS_URL=http://127.0.0.1:$PORT/
 
 nunit=$(dotnet nuget locals global-packages -l | sed 's/^global-packages: //')nunit.consolerunner/3.16.3/tools/nunit3-console.exe
 status=0
-mono "$nunit" --noresult 003_FrameworkTests/src/bin/Debug/FrameworkTests.dll \
-  004_FrameworkBusiness/tests/bin/Debug/FrameworkBusiness.Tests.dll 002_WebControlsTest/tests/bin/WebControlsTest.Tests.dll \
+mono "$nunit" --noresult FrameworkTests/src/bin/Debug/FrameworkTests.dll \
+  FrameworkBusiness/tests/bin/Debug/FrameworkBusiness.Tests.dll WebControlsTest/tests/bin/WebControlsTest.Tests.dll \
   | tee "$run/nunit.log" || status=$?
 sed -n 's/^ *Test Count: [0-9]*, Passed: \([0-9]*\), Failed: \([0-9]*\),.*/\1 passed, \2 failed/p' "$run/nunit.log"
 exit $status
