@@ -21,21 +21,17 @@ namespace Framework.Tests
             // A new request is built before every test, so settings or errors from one test never
             // carry into the next. This replaces the instance made in the constructor.
             DALReq = new DALRequest();
-            DALRequest tmpReq = DALReq;
 
-            tmpReq.CSName = "ConnectionString";
-            tmpReq.CSName = string.Empty;
-            tmpReq.IsTransactional = false;
-            tmpReq.Query = "SELECT * FROM Movies";
-            tmpReq.QueryType = QueryType.Text;
-            tmpReq.DatabaseType = DBType.MSSQL;
-
-            // This clears only the local alias, and DALReq still holds the configured request.
-            tmpReq = null;
+            DALReq.CSName = "ConnectionString";
+            DALReq.CSName = string.Empty;
+            DALReq.IsTransactional = false;
+            DALReq.Query = "SELECT * FROM Movies";
+            DALReq.QueryType = QueryType.Text;
+            DALReq.DatabaseType = DBType.MSSQL;
         }
         //----------------------------------------------------------------
         [Test]
-        public void aTest()
+        public void ExecuteDataReaderRunsTheQuery()
         {
             // The request is passed by ref, so DALReq may refer to a different object after the
             // call, and the check below reads whatever it then holds.

@@ -246,7 +246,7 @@ Public Class ProgressBar : Inherits System.Web.UI.WebControls.Image : Implements
         ' a new key for each render keeps one user's image from replacing another's; an entry
         ' unused for 20 minutes is dropped. ProgressBarHandler reads this same "key" parameter
         ' back from Cache, so it has to be the handler answering file.axd.
-        Dim strkey As String = "PBar" + Me.UniqueID.ToString + Guid.NewGuid().ToString("N")
+        Dim strkey As String = "PBar" + Me.UniqueID + Guid.NewGuid().ToString("N")
         Page.Cache.Insert(strkey, imgB, Nothing, Caching.Cache.NoAbsoluteExpiration, TimeSpan.FromMinutes(20))
         ' Decimal.ToString follows the current culture, so the decimal separator in the
         ' alternate text changes with it.
@@ -599,7 +599,7 @@ Public Class EmailMasker : Inherits System.Web.UI.WebControls.Image : Implements
         g.Dispose()
 
         ' A new key for each render, as in ProgressBar, so no user is served another's image.
-        Dim strkey As String = "EMask" + Me.UniqueID.ToString + Guid.NewGuid().ToString("N")
+        Dim strkey As String = "EMask" + Me.UniqueID + Guid.NewGuid().ToString("N")
         Page.Cache.Insert(strkey, imgB, Nothing, Caching.Cache.NoAbsoluteExpiration, TimeSpan.FromMinutes(20))
         Me.ImageUrl = Me.ResolveUrl(String.Format("file.axd?key={0}", strkey))
     End Sub
